@@ -15,7 +15,7 @@ namespace NorvotecWrapperConsole
         private static void getPrice(String jsonstr, String NorvotecType)
         {
             NorvotecCalculation request = JsonConvert.DeserializeObject<NorvotecCalculation>(jsonstr);
-            H2.Class1 h2 = new H2.Class1();
+            H2.PlateHeatExchanger h2 = new H2.PlateHeatExchanger();
             // Slot 0 is never set and stays 0; the inputs occupy slots 1 to 14, so the array must
             // hold at least 15.
             double[] Parameters = new double[15];
@@ -38,7 +38,8 @@ namespace NorvotecWrapperConsole
             Parameters[13] = request.ClosedPlates; //tesne pleskovane
             Parameters[14] = request.Discount; //doplnkova sleva
 
-            h2.Get_Price(Parameters, Results, NorvotecType);
+            string productCode = null;
+            h2.Get_Price(ref Parameters, ref Results, ref NorvotecType, ref productCode);
 
             request.PriceHEX = Results[21]; 
             request.PriceBypass = Results[22];
@@ -58,7 +59,7 @@ namespace NorvotecWrapperConsole
         private static void getPerformance(String jsonstr, String NorvotecType)
         {
             NorvotecPerformance request = JsonConvert.DeserializeObject<NorvotecPerformance>(jsonstr);
-            H2.Class1 h2 = new H2.Class1();
+            H2.PlateHeatExchanger h2 = new H2.PlateHeatExchanger();
             // Slots 0 and 12 stay 0; the highest input slot used is 15.
             double[] Parameters = new double[21];
             // The highest slot read is 44 and the array has room up to 50.
@@ -83,7 +84,7 @@ namespace NorvotecWrapperConsole
             double HEXSize = request.SizeHEX;
             double HEXChannel = request.ChannelHEX;
 
-            h2.CrossH2(Parameters, HEXSize, HEXChannel, Results); // H2 heat exchanger
+            h2.CrossH2(ref Parameters, HEXSize, HEXChannel, ref Results); // H2 heat exchanger
             request.WarmOutletFlow = Math.Round(Results[21], 1);
             // The pressure pair combines slot 22 with slot 43, and the cold pair uses slots 26 and
             // 44, both rounded to whole numbers.
