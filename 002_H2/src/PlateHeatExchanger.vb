@@ -137,7 +137,8 @@ Partial Public Class PlateHeatExchanger
         End Try
 
         Try
-            ' The bypass width is the overall width minus the plate width, e.g. 1200 - 1000 = 200.
+            ' The bypass width is the overall width minus the plate width, e.g. 1200 - 1000 = 200
+            ' mm; it is passed on in metres like the overall width.
             ' It is computed for every bypass character except "0", including characters that map
             ' to bypassCode 0 below.
             If bypassText <> "0" Then
@@ -219,7 +220,7 @@ Partial Public Class PlateHeatExchanger
         priceIn(2) = frameCode
         priceIn(3) = framePaint
         priceIn(4) = widthMeters
-        priceIn(5) = bypassWidth
+        priceIn(5) = bypassWidth / 1000
         priceIn(6) = bypassCode
         priceIn(7) = 0
         priceIn(8) = 0
@@ -231,7 +232,7 @@ Partial Public Class PlateHeatExchanger
         priceIn(14) = 0
 
         Get_Price(priceIn, priceOut, norvotecType, productCode)
-        price = priceOut(29)
+        price = priceOut(21)
 
         OUT(0) = errorCode
         OUT(1) = 999999
