@@ -53,15 +53,13 @@ Public Class Rotor
         Me.Horizontal = Horizontal
     End Sub
 
+    ''' <summary>
+    ''' 20 rpm for the sorption (HM) rotors, 10 for the others; an unknown type throws in
+    ''' GetRotorFoil.
+    ''' </summary>
     Public Function GetNominalRPM(ByVal RotorType As String) As Integer
-        Select Case RotorType
-            Case "HM1", "HM3"
-                Return 20
-            Case "ST1", "ST2", "ST3", "SC1", "SE1", "SE3", "SH1", "SH3"
-                Return 10
-            Case Else
-                Throw New ArgumentException("Invalid rotor type key " & RotorType)
-        End Select
+        If GetRotorFoil(RotorType) = RotorFoil.Sorption Then Return 20
+        Return 10
     End Function
 
     Public Function GetRotorFoil(ByVal RotorType As String) As RotorFoil

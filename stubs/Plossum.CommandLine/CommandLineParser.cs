@@ -94,7 +94,7 @@ namespace Plossum.CommandLine
         private void Parse(string[] args)
         {
             errors.Clear();
-            var seen = new HashSet<PropertyInfo>();
+            var seen = new HashSet<CommandLineOptionAttribute>();
             var queue = new Queue<string>(ExpandFiles(args));
             while (queue.Count > 0)
             {
@@ -124,8 +124,8 @@ namespace Plossum.CommandLine
 
             foreach (var group in groups.Where(g => g.Require == OptionGroupRequirement.All))
             {
-                foreach (var missing in declared.Where(d => d.Option.GroupId == group.Id && !seen.Contains(d.Property)))
-                    errors.Add("Missing required option \"" + missing.Option.Name + "\"");
+                foreach (var missing in OptionsOf(group.Id).Where(o => !seen.Contains(o)))
+                    errors.Add("Missing required option \"" + missing.Name + "\"");
             }
         }
 
@@ -166,7 +166,7 @@ namespace Plossum.CommandLine
             return null;
         }
 
-        private void Apply((PropertyInfo Property, CommandLineOptionAttribute Option)? found, string arg, Queue<string> queue, HashSet<PropertyInfo> seen)
+        private void Apply((PropertyInfo Property, CommandLineOptionAttribute Option)? found, string arg, Queue<string> queue, HashSet<CommandLineOptionAttribute> seen)
         {
             if (found == null)
             {
@@ -187,7 +187,7 @@ namespace Plossum.CommandLine
             {
                 property.SetValue(options, queue.Dequeue());
             }
-            seen.Add(property);
+            seen.Add(found.Value.Option);
         }
     }
 
