@@ -449,7 +449,7 @@ Results:
                 DeltaH2 = Enthalpy2Out - Enthalpy2In
                 Q2Heat = MassFlow2 * DeltaH2
                 Q1Heat = MassFlow1 * DeltaH1
-                Condensate = MassFlow1 * (Omega1 - Omega1Out)
+                Condensate = MassFlow1 * 3600 * (Omega1 - Omega1Out)
                 CondHeat = Condensate * 4190 * TempWall / 3600 / 1000
                 Balance = Abs(Q1Heat + CondHeat - Q2Heat) / Q2Heat * 100
                 Speed1 /= CondFactor

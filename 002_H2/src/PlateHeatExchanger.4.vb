@@ -454,6 +454,7 @@ Partial Public Class PlateHeatExchanger
                         ' = 20 gives (50 - 20.1)/2537.2 ≈ 0.0118 kg/kg.
                         OmegaHotOut = (EnthalpyHotOutNew - 1.005 * TempHotOut) / (2500 + 1.86 * TempHotOut)
                         Condensate = MassFlowHot * 3600 * (OmegaHotDry - OmegaHotOut)
+                        HumidityHot = HumidityHotSaved
                         VaporPressureHot = CDbl(0.01 * HumidityHotSaved * SaturationPressure(TempHotIn))
                         DewPointHot = CDbl(Tsat(VaporPressureHot))
                         OmegaHot = CDbl(Omega(VaporPressureHot, TotalPressure))
@@ -530,6 +531,7 @@ Partial Public Class PlateHeatExchanger
                         EffectivenessHot = (TempHotIn - TempHotOut) / (TempHotIn - TempColdIn)
                         OmegaHotOut = (EnthalpyHotOutNew - 1.005 * TempHotOut) / (2500 + 1.86 * TempHotOut)
                         Condensate = MassFlowHot * 3600 * (OmegaHotDry - OmegaHotOut)
+                        HumidityHot = HumidityHotSaved
                         VaporPressureHot = CDbl(0.01 * HumidityHotSaved * SaturationPressure(TempHotIn))
                         DewPointHot = CDbl(Tsat(VaporPressureHot))
                         OmegaHot = CDbl(Omega(VaporPressureHot, TotalPressure))
@@ -554,7 +556,7 @@ Partial Public Class PlateHeatExchanger
             EnthalpyColdOut = CDbl(Entalpi(TempColdOut, OmegaCold))
             DeltaEnthalpyCold = EnthalpyColdOut - EnthalpyColdIn
             PowerCold = MassFlowCold * DeltaEnthalpyCold
-            Condensate = MassFlowHot * (OmegaHot - OmegaHotOut)
+            Condensate = MassFlowHot * 3600 * (OmegaHot - OmegaHotOut)
             SpeedHot = SpeedHot / CondFactor
             Pdrop(Passes, ReHot, DensityHot, SpeedHot, DiameterHot, ViscosityHot, Exhaustchannel, ChannelCold, Wall, LengthHot, Beta, Pitch, Roughness, Turbulator, KoerTN, StagType, PressureDropHot)
             Pdrop(Passes, ReCold, DensityCold, SpeedCold, DiameterCold, ViscosityCold, ChannelCold, ChannelCold, Wall, LengthCold, Beta, Pitch, Roughness, Turbulator, KoerTN, StagType, PressureDropCold)

@@ -220,9 +220,11 @@ Partial Public Class PlateHeatExchanger
         Conductivity = (24.164396 + 0.082026179 * Temperature - 0.00002897809 * Temperature ^ 2) * 0.001
         Viscosity = (17.211325 + 0.043632063 * Temperature - 1.3399228000000002E-05 * Temperature ^ 2) * 0.000001
 
-        SpecHeat = 1006.23 + 0.0254454 * Temperature + 0.000359999 * Temperature ^ 2
-        Conductivity = (24.5036 + 0.0739522 * Temperature - 0.000009037729 * Temperature ^ 2) * 0.001
-        Viscosity = (17.0476 + 0.0474544 * Temperature - 0.0000231323 * Temperature ^ 2) * 0.000001
+        If Temperature < 300 Then
+            SpecHeat = 1006.23 + 0.0254454 * Temperature + 0.000359999 * Temperature ^ 2
+            Conductivity = (24.5036 + 0.0739522 * Temperature - 0.000009037729 * Temperature ^ 2) * 0.001
+            Viscosity = (17.0476 + 0.0474544 * Temperature - 0.0000231323 * Temperature ^ 2) * 0.000001
+        End If
 
     End Sub
 

@@ -83,6 +83,8 @@ Public Class PlateHeatExchangerTests
         Assert.Equal(0, VOUT(0))
         Assert.True(VOUT(35) > 0)
         Assert.InRange(VOUT(23), -5, 22)
+        ' The condensate is in kg/h: the warm flow times the drop in moisture content.
+        Assert.InRange(VOUT(31) / (VIN(1) * 3600 * (VIN(4) - VOUT(24))), 0.95, 1.05)
 
         exchanger.CrossH2(VIN, 650, 2.5, VOUT)
         Assert.Equal(1100, VOUT(0))
@@ -102,6 +104,14 @@ Public Class PlateHeatExchangerTests
 
         exchanger.Plate(Inlet(), 650, 2.5, VOUT)
         Assert.Equal(1100, VOUT(0))
+
+        ' Humid warm air takes the effectiveness correction, and the bypass passes after it
+        ' still condense, in kg/h.
+        Dim humid() As Double = Inlet()
+        humid(3) = 25 : humid(4) = 0.012 : humid(11) = 1
+        exchanger.Plate(humid, 600, 2.5, VOUT)
+        Assert.InRange(VOUT(34), 16, 18)
+        Assert.InRange(VOUT(31) / (humid(1) * 3600 * (humid(4) - VOUT(24))), 0.95, 1.05)
     End Sub
 
 End Class
