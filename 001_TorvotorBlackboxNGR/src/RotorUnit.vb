@@ -140,7 +140,7 @@ Public Class RotorUnit
 
     Private Sub SetRotorUnitTypeKey(ByVal Key As String)
         'Test key string
-        If String.IsNullOrEmpty(Key) Or Key.IndexOf(" "c) > -1 Then
+        If String.IsNullOrEmpty(Key) OrElse Key.IndexOf(" "c) > -1 Then
             Throw New ArgumentException("Invalid type key")
         End If
 
@@ -164,7 +164,7 @@ Public Class RotorUnit
                 'test second line if the first char is 'W'
                 Dim intTest As Integer
                 intTest = TypeKeyLine2.IndexOf(","c)
-                If TypeKeyLine2.Chars(0) = "W"c And TypeKeyLine2.Chars(intTest + 1) = "H"c Then
+                If TypeKeyLine2.Chars(0) = "W"c AndAlso intTest + 1 < TypeKeyLine2.Length AndAlso TypeKeyLine2.Chars(intTest + 1) = "H"c Then
                     intSeparator = TypeKeyLine2.IndexOf(","c, intTest + 1)
                     If intSeparator = -1 Then
                         intSeparator = TypeKeyLine2.Length
