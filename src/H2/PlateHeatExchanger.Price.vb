@@ -9,47 +9,46 @@ Partial Public Class PlateHeatExchanger
     ''' </summary>
     Public Sub Get_Price(ByRef pricein() As Double, ByRef priceout() As Double, ByRef sNorvotecType As String, ByRef productCode As String)
 
-        Dim faktisktM As Double
-        Dim faktisktH As Double
-        ExtractNumbers(sNorvotecType, faktisktH, faktisktM)
+        Dim plateLength As Double
+        Dim spacing As Double
+        ExtractNumbers(sNorvotecType, spacing, plateLength)
 
-        Dim width, topplateHeight, botplateHeight, thickness, inletHeight, frame, centerHeight, myqm, myqh, pumphastighet As Double
+        Dim plateThickness, priceFactor, basePrice, aluminiumArea, aluminiumMass, epoxyArea, areaPrice, epoxyPrice, epoxyMass As Double
         Dim materialFactor As Double = 1.1
         Dim yttreFaktor As Double = 0.55
-        Dim briefPlate, longPlate As Double
-        ModelValues(sNorvotecType, pricein(4), pricein(5), width, topplateHeight,
-                    botplateHeight, inletHeight, centerHeight, myqm, myqh,
-                    thickness, frame, pumphastighet, briefPlate, longPlate)
+        Dim netWidth As Double
+        ModelValues(sNorvotecType, pricein(4), pricein(5), spacing, plateThickness,
+                    priceFactor, aluminiumArea, epoxyArea, areaPrice, epoxyPrice,
+                    basePrice, aluminiumMass, epoxyMass, plateLength, netWidth)
 
 
         'fixa värdena i q:n
-        Dim verticalPlateHeight As Double
-        ' Any pricein(1) other than 0, 1 or 4 leaves verticalPlateHeight at 0, so myqm adds
+        Dim plateArea As Double
+        ' Any pricein(1) other than 0, 1 or 4 leaves plateArea at 0, so areaPrice adds
         ' nothing to the price.
         Select Case (pricein(1))
             Case Is = 0 ' kopparlod
-                verticalPlateHeight = inletHeight
-                myqh = 0
+                plateArea = aluminiumArea
+                epoxyPrice = 0
             Case Is = 1 ' gasket
-                verticalPlateHeight = centerHeight
-                myqh = myqh
+                plateArea = epoxyArea
             Case Is = 4 ' svelad/pressad
-                myqm = 0
-                myqh = 0
+                areaPrice = 0
+                epoxyPrice = 0
         End Select
 
-        'Weight Plate
-        Dim gasketThickness As Double = pricein(5)
-        Dim weightPlate As Double = pricein(4) - gasketThickness
+        'Plate width
+        Dim bypassWidth As Double = pricein(5)
+        Dim plateWidth As Double = pricein(4) - bypassWidth
 
-        priceout(28) = BreddModule(faktisktM, weightPlate)
+        priceout(28) = BreddModule(plateLength, plateWidth)
 
-        Dim flange As Double = Math.Round(LeakageTest(pricein(12), faktisktM, weightPlate), 1)
-        Dim frammatning As Double = Math.Round(ClosedPlate(pricein(13), sNorvotecType, faktisktH, faktisktM, weightPlate), 1)
-        Dim bypass As Double = Math.Round(ByPassPrice(pricein(6), pricein(5), sNorvotecType, faktisktH, faktisktM), 1)
+        Dim leakageTestPrice As Double = Math.Round(LeakageTest(pricein(12), plateLength, plateWidth), 1)
+        Dim closedPlatePrice As Double = Math.Round(ClosedPlate(pricein(13), sNorvotecType, spacing, plateLength, plateWidth), 1)
+        Dim bypassCost As Double = Math.Round(ByPassPrice(pricein(6), pricein(5), sNorvotecType, spacing, plateLength), 1)
         Dim painting As Double
         If pricein(1) = 1 Then
-            painting = Math.Round(PaintedFramework(pricein(11), pricein(5), pricein(4), sNorvotecType, faktisktH, faktisktM), 1)
+            painting = Math.Round(PaintedFramework(pricein(11), pricein(5), pricein(4), sNorvotecType, spacing, plateLength), 1)
         Else
             painting = 0
         End If
@@ -57,24 +56,23 @@ Partial Public Class PlateHeatExchanger
         Dim bypassPainting As Double
         ' Bypass painting applies only to pricein(1) = 1 with pricein(6) equal to 1 or 11.
         If (pricein(1) = 1 And (pricein(6) = 1 Or pricein(6) = 11)) Then
-            bypassPainting = Math.Round(PaintedBypass(pricein(11), pricein(6), gasketThickness, sNorvotecType, faktisktH, faktisktM), 1)
+            bypassPainting = Math.Round(PaintedBypass(pricein(11), pricein(6), bypassWidth, sNorvotecType, spacing, plateLength), 1)
         ElseIf (pricein(1) = 0 Or pricein(6) = 0) Then
             bypassPainting = 0
         End If
 
-        Dim platePrice As Double = flange + bypass + frammatning + painting + bypassPainting
+        Dim platePrice As Double = leakageTestPrice + bypassCost + closedPlatePrice + painting + bypassPainting
 
         Dim damper As Double = 0
-        ' The 1x, 4x and 9x height groups match the 1, 4 and 9 module multipliers in the weight
-        ' below. Only the smallest sizes get a damper cost, and any other faktisktM leaves the
-        ' height unscaled.
-        If (faktisktM = 500 Or faktisktM = 600 Or faktisktM = 700 Or faktisktM = 750 Or faktisktM = 850 Or faktisktM = 1000) Then
-            verticalPlateHeight = verticalPlateHeight
-            damper = Math.Round((72.4 * botplateHeight * 11.2), 0)
-        ElseIf (faktisktM = 1200 Or faktisktM = 1400 Or faktisktM = 1500 Or faktisktM = 1700 Or faktisktM = 2000) Then
-            verticalPlateHeight = 4 * verticalPlateHeight
-        ElseIf (faktisktM = 2250 Or faktisktM = 2550 Or faktisktM = 3000) Then
-            verticalPlateHeight = 9 * verticalPlateHeight
+        ' The 1x, 4x and 9x area groups match the 1, 4 and 9 module multipliers in the weight
+        ' below. Only the smallest sizes get a damper cost, and any other plateLength leaves the
+        ' area unscaled.
+        If (plateLength = 500 Or plateLength = 600 Or plateLength = 700 Or plateLength = 750 Or plateLength = 850 Or plateLength = 1000) Then
+            damper = Math.Round((72.4 * priceFactor * 11.2), 0)
+        ElseIf (plateLength = 1200 Or plateLength = 1400 Or plateLength = 1500 Or plateLength = 1700 Or plateLength = 2000) Then
+            plateArea = 4 * plateArea
+        ElseIf (plateLength = 2250 Or plateLength = 2550 Or plateLength = 3000) Then
+            plateArea = 9 * plateArea
         End If
 
         Dim totalPrice As Double
@@ -83,20 +81,20 @@ Partial Public Class PlateHeatExchanger
         If pricein(10) = 1 Then ' CaseHack Heaters
             ' 1 / (1 - 0.55) * 1.1 gives a factor of about 2.444. The bypass is taken out here and
             ' reported on its own in priceout(22).
-            totalPrice = botplateHeight * (1 / (1 - yttreFaktor)) * materialFactor * (myqm * verticalPlateHeight + myqh + platePrice + thickness)
-            totalByPass = (ByPassPrice(pricein(6), pricein(5), sNorvotecType, faktisktH, faktisktM) + bypassPainting) * botplateHeight * (1 / (1 - yttreFaktor)) * materialFactor
+            totalPrice = priceFactor * (1 / (1 - yttreFaktor)) * materialFactor * (areaPrice * plateArea + epoxyPrice + platePrice + basePrice)
+            totalByPass = (ByPassPrice(pricein(6), pricein(5), sNorvotecType, spacing, plateLength) + bypassPainting) * priceFactor * (1 / (1 - yttreFaktor)) * materialFactor
             totalPrice = totalPrice - totalByPass
         ElseIf pricein(10) = 2 Then
             ' Two units double both totals. Any pricein(10) other than 1 or 2 leaves both totals
             ' at 0.
-            totalPrice = 2 * (botplateHeight * (1 / (1 - yttreFaktor)) * materialFactor * (myqm * verticalPlateHeight + myqh + platePrice + thickness))
-            totalByPass = 2 * (ByPassPrice(pricein(6), pricein(5), sNorvotecType, faktisktH, faktisktM) + bypassPainting) * botplateHeight * (1 / (1 - yttreFaktor)) * materialFactor
+            totalPrice = 2 * (priceFactor * (1 / (1 - yttreFaktor)) * materialFactor * (areaPrice * plateArea + epoxyPrice + platePrice + basePrice))
+            totalByPass = 2 * (ByPassPrice(pricein(6), pricein(5), sNorvotecType, spacing, plateLength) + bypassPainting) * priceFactor * (1 / (1 - yttreFaktor)) * materialFactor
             totalPrice = totalPrice - totalByPass
         End If
 
 
         ' The factors multiply, so their order does not matter: 1000 * 0.965 * 1.07 = 1032.55.
-        If faktisktM >= 1200 Then
+        If plateLength >= 1200 Then
             totalPrice *= 0.965
             totalByPass *= 0.965
         End If
@@ -116,17 +114,17 @@ Partial Public Class PlateHeatExchanger
         ' Uses the same pricein(14) percent discount as the total above. For example, 10 gives
         ' x0.9.
         priceout(25) = Math.Round(totalByPass * (1 - pricein(14) / 100), 0) 'Ibypass
-        priceout(27) = gasketThickness
+        priceout(27) = bypassWidth
 
         Dim Vikt As Double = 0
 
 
-        If (faktisktM = 500 Or faktisktM = 600 Or faktisktM = 700 Or faktisktM = 750 Or faktisktM = 850 Or faktisktM = 1000) Then
-            Vikt = pumphastighet + Weight_Bypass(gasketThickness, faktisktM, pricein(6)) + Weight_Gable(faktisktM) * BreddModule(faktisktM, longPlate) + Weight_Profil(weightPlate, faktisktM) + Weight_Lim(weightPlate, faktisktM) + 1 * BreddModule(faktisktM, longPlate)
-        ElseIf (faktisktM = 1200 Or faktisktM = 1400 Or faktisktM = 1500 Or faktisktM = 1700 Or faktisktM = 2000) Then
-            Vikt = pumphastighet + Weight_Bypass(gasketThickness, faktisktM, pricein(6)) + Weight_Gable(faktisktM) * BreddModule(faktisktM, longPlate) + Weight_Profil(weightPlate, faktisktM) + Weight_Lim(weightPlate, faktisktM) + 4 * BreddModule(faktisktM, longPlate)
-        ElseIf (faktisktM = 2250 Or faktisktM = 2550 Or faktisktM = 3000) Then
-            Vikt = pumphastighet + Weight_Bypass(gasketThickness, faktisktM, pricein(6)) + Weight_Gable(faktisktM) * BreddModule(faktisktM, longPlate) + Weight_Profil(weightPlate, faktisktM) + Weight_Lim(weightPlate, faktisktM) + 9 * BreddModule(faktisktM, longPlate)
+        If (plateLength = 500 Or plateLength = 600 Or plateLength = 700 Or plateLength = 750 Or plateLength = 850 Or plateLength = 1000) Then
+            Vikt = epoxyMass + Weight_Bypass(bypassWidth, plateLength, pricein(6)) + Weight_Gable(plateLength) * BreddModule(plateLength, netWidth) + Weight_Profil(plateWidth, plateLength) + Weight_Lim(plateWidth, plateLength) + 1 * BreddModule(plateLength, netWidth)
+        ElseIf (plateLength = 1200 Or plateLength = 1400 Or plateLength = 1500 Or plateLength = 1700 Or plateLength = 2000) Then
+            Vikt = epoxyMass + Weight_Bypass(bypassWidth, plateLength, pricein(6)) + Weight_Gable(plateLength) * BreddModule(plateLength, netWidth) + Weight_Profil(plateWidth, plateLength) + Weight_Lim(plateWidth, plateLength) + 4 * BreddModule(plateLength, netWidth)
+        ElseIf (plateLength = 2250 Or plateLength = 2550 Or plateLength = 3000) Then
+            Vikt = epoxyMass + Weight_Bypass(bypassWidth, plateLength, pricein(6)) + Weight_Gable(plateLength) * BreddModule(plateLength, netWidth) + Weight_Profil(plateWidth, plateLength) + Weight_Lim(plateWidth, plateLength) + 9 * BreddModule(plateLength, netWidth)
         End If
 
 

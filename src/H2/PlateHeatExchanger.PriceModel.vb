@@ -1,87 +1,85 @@
 Partial Public Class PlateHeatExchanger
 #Region "Private Value Objects"
 
-    Sub ModelValues(ByRef sNorvotecType As String, ByRef PlateBreddVal As Double, ByRef BypassBreddVal As Double, ByRef Platavstand As Double, ByRef thick As Double, ByRef T As Double, ByRef AtotAl As Double, ByRef AtotEpoxy As Double, ByRef kal As Double, ByRef kep As Double, ByRef B As Double, ByRef MassAl As Double, ByRef MassEpoxy As Double, ByRef PlateLangd As Double, ByRef Bredd As Double)
+    Sub ModelValues(ByRef sNorvotecType As String, ByRef PlateBreddVal As Double, ByRef BypassBreddVal As Double, ByRef Platavstand As Double, ByRef thick As Double, ByRef PriceFactor As Double, ByRef AtotAl As Double, ByRef AtotEpoxy As Double, ByRef kal As Double, ByRef kep As Double, ByRef BasePrice As Double, ByRef MassAl As Double, ByRef MassEpoxy As Double, ByRef PlateLangd As Double, ByRef Bredd As Double)
         ExtractNumbers(sNorvotecType, Platavstand, PlateLangd)
-        T = 0.105263
+        PriceFactor = 0.105263
         ' Plate length in metres, for example 1200 becomes 1.2. The exact equality tests below
         ' only match the listed lengths.
-        Dim intPlateLangd = PlateLangd / 1000
+        Dim PlateLangdM = PlateLangd / 1000
         Bredd = PlateBreddVal - BypassBreddVal
-        Dim Platavsatnd2 = Platavstand / 1000
+        Dim PlatavstandM = Platavstand / 1000
 
         ' The plate thickness in metres (0.13 mm) is added to the gap to give the plate pitch.
         thick = 0.00013000000000000002
-        If intPlateLangd = 0.5 Then
+        If PlateLangdM = 0.5 Then
             kal = 52.11
-            B = 400
-        ElseIf intPlateLangd = 0.6 Then
+            BasePrice = 400
+        ElseIf PlateLangdM = 0.6 Then
             kal = 42.28
-            B = 697
-        ElseIf intPlateLangd = 0.7 Then
+            BasePrice = 697
+        ElseIf PlateLangdM = 0.7 Then
             kal = 37.05
-            B = 634
-        ElseIf intPlateLangd = 0.75 Then
+            BasePrice = 634
+        ElseIf PlateLangdM = 0.75 Then
             kal = 37.05
-            B = 634
-        ElseIf intPlateLangd = 0.85 Then
+            BasePrice = 634
+        ElseIf PlateLangdM = 0.85 Then
             kal = 37.95
-            B = 1039
-        ElseIf intPlateLangd = 1 Then
+            BasePrice = 1039
+        ElseIf PlateLangdM = 1 Then
             kal = 35.63
-            B = 651
-        ElseIf intPlateLangd = 1.2 Then
+            BasePrice = 651
+        ElseIf PlateLangdM = 1.2 Then
             kal = 39.66
-            B = 1236
-        ElseIf intPlateLangd = 1.4 Then
+            BasePrice = 1236
+        ElseIf PlateLangdM = 1.4 Then
             kal = 42.67
-            B = 4784
-        ElseIf intPlateLangd = 1.5 Then
+            BasePrice = 4784
+        ElseIf PlateLangdM = 1.5 Then
             kal = 42.67
-            B = 4784
-        ElseIf intPlateLangd = 1.7 Then
+            BasePrice = 4784
+        ElseIf PlateLangdM = 1.7 Then
             kal = 40.1
-            B = 8416
-        ElseIf intPlateLangd = 2 Then
+            BasePrice = 8416
+        ElseIf PlateLangdM = 2 Then
             kal = 41.91
-            B = 5010
-        ElseIf intPlateLangd = 2.25 Then
+            BasePrice = 5010
+        ElseIf PlateLangdM = 2.25 Then
             kal = 42.67
-            B = 9864
-        ElseIf intPlateLangd = 2.55 Then
+            BasePrice = 9864
+        ElseIf PlateLangdM = 2.55 Then
             kal = 40.1
-            B = 17637
-        ElseIf intPlateLangd = 3 Then
+            BasePrice = 17637
+        ElseIf PlateLangdM = 3 Then
             kal = 41.91
-            B = 10459
+            BasePrice = 10459
         Else
-            ' Any length not in this list leaves the routine here, so kal, B, AtotAl, AtotEpoxy,
-            ' MassAl, MassEpoxy and kep keep whatever the caller passed in. Bredd, thick and T are
-            ' already set.
+            ' Any length not in this list leaves the routine here, so kal, BasePrice, AtotAl,
+            ' AtotEpoxy, MassAl, MassEpoxy and kep keep whatever the caller passed in. Bredd, thick
+            ' and PriceFactor are already set.
             Exit Sub
         End If
 
         If Platavstand > 4 Then
             ' Above 4 mm, kal rises by 5 per extra millimetre of gap. A 6 mm gap adds 5 × 0.002 ×
             ' 1000 = 10.
-            kal = kal + ((5 * (Platavsatnd2 - 0.004)) * 1000)
-        ElseIf Platavstand <= 4 Then
-            kal = kal
+            kal = kal + ((5 * (PlatavstandM - 0.004)) * 1000)
         End If
 
         ' This is plates per width module: usable width over plate pitch (gap plus thickness).
         ' Math.Round uses banker's rounding, so an exact .5 goes to the even neighbour. Example:
         ' Bredd 1.0, length 600, gap 4 mm gives 0.96 / 0.00413 = 232.45, then 232.95, which rounds
         ' to 233.
-        Dim HeightPlate = Math.Round((CDbl(Bredd / BreddModule(PlateLangd, Bredd)) - (0.04)) / (Platavsatnd2 + thick) + 0.5)
-        Dim HeightPlate2 As Double
+        Dim PlateCount = Math.Round((CDbl(Bredd / BreddModule(PlateLangd, Bredd)) - (0.04)) / (PlatavstandM + thick) + 0.5)
+        Dim Plates As Double
         ' The plate count is kept even; for example 233 becomes 234.
-        If (HeightPlate Mod 2) = 1.0 Then
-            HeightPlate2 = HeightPlate + 1
+        If (PlateCount Mod 2) = 1.0 Then
+            Plates = PlateCount + 1
         Else
-            HeightPlate2 = HeightPlate
+            Plates = PlateCount
         End If
-        HeightPlate2 = HeightPlate2 * BreddModule(PlateLangd, Bredd)
+        Plates = Plates * BreddModule(PlateLangd, Bredd)
         AtotAl = 0
         AtotEpoxy = 0
         MassAl = 0
@@ -91,18 +89,18 @@ Partial Public Class PlateHeatExchanger
         ' the mass is multiplied by 4 or 9. Epoxy adds 0.006 m to each side. Example: 234 plates
         ' of side 0.6 give 84.24 m² and 84.24 × 0.00013 × 2700 = 29.57 kg.
         If PlateLangd = 500 Or PlateLangd = 600 Or PlateLangd = 700 Or PlateLangd = 750 Or PlateLangd = 850 Or PlateLangd = 1000 Then
-            AtotAl = HeightPlate2 * (intPlateLangd ^ 2)
-            AtotEpoxy = HeightPlate2 * ((intPlateLangd + 0.006) ^ 2)
+            AtotAl = Plates * (PlateLangdM ^ 2)
+            AtotEpoxy = Plates * ((PlateLangdM + 0.006) ^ 2)
             MassAl = AtotAl * thick * densitet
             MassEpoxy = AtotEpoxy * thick * densitet
         ElseIf PlateLangd = 1200 Or PlateLangd = 1400 Or PlateLangd = 1500 Or PlateLangd = 1700 Or PlateLangd = 2000 Then
-            AtotAl = HeightPlate2 * ((intPlateLangd / 2) ^ 2)
-            AtotEpoxy = HeightPlate2 * (((intPlateLangd / 2) + 0.006) ^ 2)
+            AtotAl = Plates * ((PlateLangdM / 2) ^ 2)
+            AtotEpoxy = Plates * (((PlateLangdM / 2) + 0.006) ^ 2)
             MassAl = 4 * AtotAl * thick * densitet
             MassEpoxy = 4 * AtotEpoxy * thick * densitet
         ElseIf PlateLangd = 2250 Or PlateLangd = 2550 Or PlateLangd = 3000 Then
-            AtotAl = HeightPlate2 * ((intPlateLangd / 3) ^ 2)
-            AtotEpoxy = HeightPlate2 * (((intPlateLangd / 3) + 0.006) ^ 2)
+            AtotAl = Plates * ((PlateLangdM / 3) ^ 2)
+            AtotEpoxy = Plates * (((PlateLangdM / 3) + 0.006) ^ 2)
             MassAl = 9 * AtotAl * thick * densitet
             MassEpoxy = 9 * AtotEpoxy * thick * densitet
         End If
