@@ -39,20 +39,20 @@ Public Class Damper
         Dim DamperLinkage, DamperDamperCirculate, DamperDamper3Factor As Double
         Dim DamperType As Integer
         Dim SellPrice As Double
-        Dim A1, A2 As Double
+        Dim TotalWidth, BypassWidth As Double
         Dim DamperWidth, ExchangerWidth As Double
         Dim DamperNo As String
 
         ' The inputs are scaled by 1000 into the units the price tables expect, that is the 200 to
         ' 900 interpolation and the 1001 and 2501 steps.
-        A1 = pricein(4) * 1000
-        A2 = pricein(5) * 1000
+        TotalWidth = pricein(4) * 1000
+        BypassWidth = pricein(5) * 1000
         DamperWidth = pricein(7) * 1000
         DamperType = CInt(pricein(8))
 
-        ' This is the width left for the exchanger part once the A2 section is taken off. For
-        ' example 1400 - 400 = 1000.
-        ExchangerWidth = A1 - A2
+        ' This is the width left for the exchanger part once the bypass is taken off. For example
+        ' 1400 - 400 = 1000.
+        ExchangerWidth = TotalWidth - BypassWidth
 
         DamperNo = GetExchangerNumber(sNorvotecType)
 
@@ -67,7 +67,7 @@ Public Class Damper
 
             Case 35
                 Call GetDamperForBypassPrice(DamperNo, DamperWidth, DamperBypass)
-                Call GetEngineShelfPrice(DamperNo, A1, DamperEngineShelf)
+                Call GetEngineShelfPrice(DamperNo, TotalWidth, DamperEngineShelf)
                 DamperBypass = DamperBypass + DamperEngineShelf
 
 
@@ -83,7 +83,7 @@ Public Class Damper
                 'A110		ramstag		
                 '		        rörlänkage
                 Call GetDamperPrice(DamperNo, DamperWidth, ExchangerWidth, DamperBypass)
-                Call GetEngineShelfPrice(DamperNo, A1, DamperEngineShelf)
+                Call GetEngineShelfPrice(DamperNo, TotalWidth, DamperEngineShelf)
                 DamperBypass = DamperBypass + DamperEngineShelf
 
             Case Is = 13, 43
@@ -91,17 +91,17 @@ Public Class Damper
                 'A112		2st spjäll maskinhus	Heights=4
                 Call GetDamperForBypassPrice(DamperNo, (ExchangerWidth), DamperBypass)
                 'A100		bypassspjäll 50%
-                Call GetDamperForBypassPrice(DamperNo, (A2), DamperBypass5)
+                Call GetDamperForBypassPrice(DamperNo, (BypassWidth), DamperBypass5)
                 'A110		ramstag		
                 '		2x rörlänkage
-                Call GetLinkagePrice(DamperNo, A1, DamperLinkage)
+                Call GetLinkagePrice(DamperNo, TotalWidth, DamperLinkage)
                 DamperBypass = DamperBypass + DamperBypass5 + DamperLinkage
 
             Case Is = 4
                 'A100		bypassspjäll 50%
                 Call GetDamperForBypassPrice(DamperNo, (ExchangerWidth / 2), DamperBypass)
                 'A103		1/3-delning
-                Call GetDamperPrice(DamperNo, ((ExchangerWidth / 2)) + A2, ((ExchangerWidth / 2)) + A2, DamperMarg)
+                Call GetDamperPrice(DamperNo, ((ExchangerWidth / 2)) + BypassWidth, ((ExchangerWidth / 2)) + BypassWidth, DamperMarg)
                 DamperBypass = DamperBypass + DamperMarg
 
             Case Is = 15
@@ -111,10 +111,10 @@ Public Class Damper
                 ' doubled.
                 DamperBypass = 2 * DamperBypass
                 'A100		bypassspjäll 50%
-                Call GetDamperForBypassPrice(DamperNo, (A2), DamperBypass5)
+                Call GetDamperForBypassPrice(DamperNo, (BypassWidth), DamperBypass5)
                 'A110		ramstag		
                 '		2x rörlänkage
-                Call GetLinkagePrice(DamperNo, A1, DamperLinkage)
+                Call GetLinkagePrice(DamperNo, TotalWidth, DamperLinkage)
                 ' One linkage for each of the two dampers.
                 DamperLinkage = 2 * DamperLinkage
                 DamperBypass = DamperBypass + DamperBypass5 + DamperLinkage
@@ -123,40 +123,40 @@ Public Class Damper
                 'A100		bypassspjäll 50%
                 Call GetDamperForBypassPrice(DamperNo, (ExchangerWidth / 2), DamperBypass)
                 'A103		1/3-delning
-                Call GetDamperPrice(DamperNo, (ExchangerWidth / 2) + A2, (ExchangerWidth / 2) + A2, DamperMarg)
-                Call GetEngineShelfPrice(DamperNo, A1, DamperEngineShelf)
+                Call GetDamperPrice(DamperNo, (ExchangerWidth / 2) + BypassWidth, (ExchangerWidth / 2) + BypassWidth, DamperMarg)
+                Call GetEngineShelfPrice(DamperNo, TotalWidth, DamperEngineShelf)
                 DamperBypass = DamperBypass + DamperMarg + DamperEngineShelf
 
             Case Is = 3
-                Call GetDamperForBypassPrice(DamperNo, (A2), DamperBypass)
+                Call GetDamperForBypassPrice(DamperNo, (BypassWidth), DamperBypass)
                 Call GetDamper3Factor(DamperNo, DamperDamper3Factor)
-                ' Type 3 is priced as the A2-width bypass damper times a size-dependent factor.
+                ' Type 3 is priced as the bypass-width damper times a size-dependent factor.
                 DamperBypass = DamperBypass * DamperDamper3Factor
 
             Case 10, 17, 41
-                Call GetDamperForBypassPrice(DamperNo, A2, DamperBypass)
+                Call GetDamperForBypassPrice(DamperNo, BypassWidth, DamperBypass)
             Case Is = 7, 8, 39, 40
                 Call GetDamperPrice(DamperNo, DamperWidth, ExchangerWidth, DamperDamperCirculate)
-                Call GetDamperForBypassPrice(DamperNo, (A2), DamperBypass5)
+                Call GetDamperForBypassPrice(DamperNo, (BypassWidth), DamperBypass5)
                 DamperBypass = DamperDamperCirculate + DamperBypass5
 
             Case Is = 34, 38
                 Call GetDamperPrice(DamperNo, DamperWidth, ExchangerWidth, DamperDamperCirculate)
-                Call GetDamperForBypassPrice(DamperNo, (A2), DamperBypass10)
-                Call GetEngineShelfPrice(DamperNo, A1, DamperEngineShelf)
+                Call GetDamperForBypassPrice(DamperNo, (BypassWidth), DamperBypass10)
+                Call GetEngineShelfPrice(DamperNo, TotalWidth, DamperEngineShelf)
                 DamperBypass = DamperDamperCirculate + DamperBypass10 + DamperEngineShelf
 
             Case Is = 12, 42
                 Call GetDamperForBypassPrice(DamperNo, (ExchangerWidth / 2), DamperBypass)
-                Call GetDamperPrice(DamperNo, (ExchangerWidth / 2) + A2, (ExchangerWidth / 2) + A2, DamperMarg)
-                Call GetDamperForBypassPrice(DamperNo, (A2), DamperBypass5)
+                Call GetDamperPrice(DamperNo, (ExchangerWidth / 2) + BypassWidth, (ExchangerWidth / 2) + BypassWidth, DamperMarg)
+                Call GetDamperForBypassPrice(DamperNo, (BypassWidth), DamperBypass5)
                 DamperBypass = DamperBypass + DamperMarg + DamperBypass5
 
             Case Is = 37, 44
                 Call GetDamperForBypassPrice(DamperNo, (ExchangerWidth / 2), DamperBypass)
-                Call GetDamperPrice(DamperNo, (ExchangerWidth / 2) + A2, (ExchangerWidth / 2) + A2, DamperMarg)
-                Call GetDamperForBypassPrice(DamperNo, (A2), DamperBypass5)
-                Call GetEngineShelfPrice(DamperNo, A1, DamperEngineShelf)
+                Call GetDamperPrice(DamperNo, (ExchangerWidth / 2) + BypassWidth, (ExchangerWidth / 2) + BypassWidth, DamperMarg)
+                Call GetDamperForBypassPrice(DamperNo, (BypassWidth), DamperBypass5)
+                Call GetEngineShelfPrice(DamperNo, TotalWidth, DamperEngineShelf)
                 DamperBypass = DamperBypass + DamperMarg + DamperBypass5 + DamperEngineShelf
 
         End Select
@@ -331,9 +331,9 @@ Public Class Damper
     End Sub
 
 
-    Public Sub GetEngineShelfPrice(ByVal exchangeNumber As String, ByVal totalWidth As Double, ByRef motorShelfPrice As Double)
+    Public Sub GetEngineShelfPrice(ByVal exchangerNumber As String, ByVal totalWidth As Double, ByRef motorShelfPrice As Double)
 
-        Select Case exchangeNumber
+        Select Case exchangerNumber
             Case "0425", "0490", "0500", "0600"
                 motorShelfPrice = 116
             Case "0700", "0750", "0800", "0850", "1000", "1200"
@@ -474,9 +474,9 @@ Public Class Damper
 
     End Sub
 
-    Public Sub GetDamper3Factor(ByVal exchangeNumber As String, ByRef factor As Double)
+    Public Sub GetDamper3Factor(ByVal exchangerNumber As String, ByRef factor As Double)
 
-        Select Case exchangeNumber
+        Select Case exchangerNumber
             Case "0425"
                 factor = 1.3
             Case "0490", "0500"

@@ -185,7 +185,6 @@ Partial Public Class PlateHeatExchanger
         ExtractNumbers(sNorvotecType, Platavstand, PlateLangd)
 
         Dim NL = PlateLangd / 1000
-        W = W
         Dim L2 = NL ^ 2
         If CodeByPass = 0 Or W = 0 Then
             ByPassPrice = 0
@@ -243,11 +242,11 @@ Partial Public Class PlateHeatExchanger
     End Function
 
     Function LeakageTest(ByVal TestLeakage As Double, ByVal PlateLangd As Double, ByVal Bredden As Double) As Object
-        Dim Probeffective = 0.105263
+        Dim PriceFactor = 0.105263
         If TestLeakage = 1 Then
             ' Scales with the number of width modules. Example: 2 modules gives about 228 × 2 =
             ' 456.
-            LeakageTest = (24 / Probeffective) * BreddModule(PlateLangd, Bredden)
+            LeakageTest = (24 / PriceFactor) * BreddModule(PlateLangd, Bredden)
         ElseIf TestLeakage = 0 Then
             LeakageTest = 0
         Else
@@ -256,7 +255,7 @@ Partial Public Class PlateHeatExchanger
     End Function
 
     Function ClosedPlate(ByVal ClosedPlateCuttingEdges As Double, ByVal sNorvotecType As String, ByVal Platavstand As Double, ByVal PlateLangd As Double, ByVal Bredd As Double) As Object
-        Dim Probeffective = 0.105263
+        Dim PriceFactor = 0.105263
         Dim PlateHight As Double
         ExtractNumbers(sNorvotecType, Platavstand, PlateLangd)
 
@@ -274,11 +273,11 @@ Partial Public Class PlateHeatExchanger
         If ClosedPlateCuttingEdges = 0 Then
             ClosedPlate = 0
         ElseIf PlateModule(PlateLangd) = 1 Then
-            ClosedPlate = (116 / Probeffective) * (NumberOfPlates)
+            ClosedPlate = (116 / PriceFactor) * (NumberOfPlates)
         ElseIf PlateModule(PlateLangd) = 2 Then
-            ClosedPlate = (309 / Probeffective) * (NumberOfPlates)
+            ClosedPlate = (309 / PriceFactor) * (NumberOfPlates)
         ElseIf PlateModule(PlateLangd) = 3 Then
-            ClosedPlate = (694 / Probeffective) * (NumberOfPlates)
+            ClosedPlate = (694 / PriceFactor) * (NumberOfPlates)
         Else
             ClosedPlate = 0
         End If
