@@ -9,7 +9,7 @@ Partial Public Class PlateHeatExchanger
         Dim ErrorCode As Integer
         Dim Ch As Boolean
         Dim RefNr As Integer
-        Dim RefNrText As String = vbNullString
+        Dim Turbulator As String = vbNullString
         Dim FlowDir As Integer
         Dim HH, Beta, eps2s, eps As Double
         Dim bs As Integer
@@ -42,8 +42,8 @@ Partial Public Class PlateHeatExchanger
         Dim A0, A1, A2, B0, B1, EffDrop, HumFactor As Double
         Dim DewPoint, QSensible, QLatent, HOut As Double
         Dim P0, P1, P2, P3, P4, PressureBar, R0, R1, R2, R3, R4 As Double
-        Dim Pdrop1, Pdrop2, PlateFrac, PlattkorrPct, Plattkorr, DT61, DT62 As Double
-        Dim Flow1Save, Temp1Save, Massflowin1, Massflowin2 As Double
+        Dim Pdrop1, Pdrop2, PlateFrac, PlattkorrPct, Plattkorr, Pdrop1Std, Pdrop2Std As Double
+        Dim Flow1Save, Temp1Save, Omega1OutFinal, Omega2Out As Double
         Dim Index As Integer
 
         ' The match is exact, so any other value, including a rounded near miss, returns 1100
@@ -67,7 +67,7 @@ Partial Public Class PlateHeatExchanger
             Dim refvalue As Integer = 5
             RefNr = 1
             HH = 180
-            RefNrText = "E"
+            Turbulator = "E"
             Beta = 20
             eps2s = 0.13
             If Size <= 1000 Then bs = 1
@@ -249,8 +249,8 @@ Partial Public Class PlateHeatExchanger
                         Pr1 = Prandtlnumber(Cp1, Visc1, K1)
                         Pr2 = Prandtlnumber(Cp2, Visc2, K2)
 
-                        Call HTUBE(Re1, Pr1, Dh1, Zc, Roughness, Pitch, RefNrText, Texts, Nu1, Exhaustchannel, Size)
-                        Call HTUBE(Re2, Pr2, Dh2, Zm, Roughness, Pitch, RefNrText, Texts, Nu2, Exhaustchannel, Size)
+                        Call HTUBE(Re1, Pr1, Dh1, Zc, Roughness, Pitch, Turbulator, Texts, Nu1, Exhaustchannel, Size)
+                        Call HTUBE(Re2, Pr2, Dh2, Zm, Roughness, Pitch, Turbulator, Texts, Nu2, Exhaustchannel, Size)
 
                         Alpha1 = K1 * Nu1 / Dh1
                         Alpha2 = K2 * Nu2 / Dh2
@@ -455,8 +455,8 @@ Results:
                 Speed1 /= CondFactor
 
                 '*** Pressure drop calculation.
-                Call Pdrop(Passes, Re1, Dens1, Speed1, Dh1, Visc1, Exhaustchannel, Dex, eps2s, Zc, Beta, Pitch, Roughness, RefNrText, Texts, FlowDir, Pdrop1)
-                Call Pdrop(Passes, Re2, Dens2, Speed2, Dh2, Visc2, Dex, Dex, eps2s, Zm, Beta, Pitch, Roughness, RefNrText, Texts, FlowDir, Pdrop2)
+                Call Pdrop(Passes, Re1, Dens1, Speed1, Dh1, Visc1, Exhaustchannel, Dex, eps2s, Zc, Beta, Pitch, Roughness, Turbulator, Texts, FlowDir, Pdrop1)
+                Call Pdrop(Passes, Re2, Dens2, Speed2, Dh2, Visc2, Dex, Dex, eps2s, Zm, Beta, Pitch, Roughness, Turbulator, Texts, FlowDir, Pdrop2)
 
                 If Size = 850 And Exhaustchannel = 0.002 Then
                     ' The offset applies when either side is above 80 and either side is below
@@ -485,8 +485,8 @@ Results:
                 Pdrop2 *= Plattkorr
 
                 NewBypassWidth = 0
-                DT61 = Pdrop1 * (Dens1 / 1.2)
-                DT62 = Pdrop2 * (Dens2 / 1.2)
+                Pdrop1Std = Pdrop1 * (Dens1 / 1.2)
+                Pdrop2Std = Pdrop2 * (Dens2 / 1.2)
 
                 NewBypassWidth = 0
                 ' RW becomes True once the width is clamped to its minimum. It is never reset,
@@ -534,13 +534,13 @@ Eqend:
                 If VIN(2) < VIN(6) Then
                     Pdrop1 = (1 + Diffpressure(Abs(VIN(6) - VIN(2)), Exhaustchannel * 1000)) * Pdrop1
                     Pdrop2 = (1 - Diffpressure(Abs(VIN(6) - VIN(2)), Exhaustchannel * 1000)) * Pdrop2
-                    DT61 = Pdrop1 * (Dens1 / 1.2)
-                    DT62 = Pdrop2 * (Dens2 / 1.2)
+                    Pdrop1Std = Pdrop1 * (Dens1 / 1.2)
+                    Pdrop2Std = Pdrop2 * (Dens2 / 1.2)
                 Else
                     Pdrop1 = (1 - Diffpressure(Abs(VIN(2) - VIN(6)), Exhaustchannel * 1000)) * Pdrop1
                     Pdrop2 = (1 + Diffpressure(Abs(VIN(2) - VIN(6)), Exhaustchannel * 1000)) * Pdrop2
-                    DT61 = Pdrop1 * (Dens1 / 1.2)
-                    DT62 = Pdrop2 * (Dens2 / 1.2)
+                    Pdrop1Std = Pdrop1 * (Dens1 / 1.2)
+                    Pdrop2Std = Pdrop2 * (Dens2 / 1.2)
                 End If
             End If
 
@@ -555,8 +555,8 @@ Eqend:
                 Flow1 = 1.0132499997084372 * (Flow1 / 3600) * AirDensity(AtmPressure, 0, Temp1In)
                 Flow2 = 1.0132499997084372 * (Flow2 / 3600) * AirDensity(AtmPressure, 0, Temp2In)
 
-                Massflowin1 = Omega(Pv1Out / SaturationPressure(T1Out) * SaturationPressure(T1Out), AtmPressure)
-                Massflowin2 = Omega(Pc2 / SaturationPressure(T2Out) * SaturationPressure(T2Out), AtmPressure)
+                Omega1OutFinal = Omega(Pv1Out / SaturationPressure(T1Out) * SaturationPressure(T1Out), AtmPressure)
+                Omega2Out = Omega(Pc2 / SaturationPressure(T2Out) * SaturationPressure(T2Out), AtmPressure)
 
                 For Index = 1 To 19
                     VOUT(Index) = VIN(Index)
@@ -564,11 +564,11 @@ Eqend:
                 VOUT(21) = Flow1
                 VOUT(22) = VIN(2) - Pdrop1
                 VOUT(23) = T1Out
-                VOUT(24) = Massflowin1
+                VOUT(24) = Omega1OutFinal
                 VOUT(25) = Flow2
                 VOUT(26) = VIN(6) - Pdrop2
                 VOUT(27) = T2Out
-                VOUT(28) = Massflowin2
+                VOUT(28) = Omega2Out
                 VOUT(29) = Q2Heat * 1000
                 VOUT(31) = Condensate
                 VOUT(32) = Eff1
@@ -577,8 +577,8 @@ Eqend:
                 VOUT(35) = BypassWidth / 1000
                 VOUT(37) = Velocity1
                 VOUT(38) = Velocity2
-                VOUT(43) = VIN(2) - DT61
-                VOUT(44) = VIN(6) - DT62
+                VOUT(43) = VIN(2) - Pdrop1Std
+                VOUT(44) = VIN(6) - Pdrop2Std
             Else
                 ' VOUT(31) still holds the first pass's condensate here.
                 If VOUT(31) <> 0 Then

@@ -184,8 +184,6 @@ Partial Public Class PlateHeatExchanger
 
 	Public Sub Crossflow(ByRef E1 As Object, ByRef E2 As Object, ByVal NTU1 As Object, ByVal NTU2 As Object, ByRef m As Object)
 
-		Dim E1r21 As Double
-		Dim E2r22 As Double
 		Dim E1temp As Double
 		Dim bdel As Double
 		Dim edel As Double
@@ -208,8 +206,6 @@ Partial Public Class PlateHeatExchanger
 		E1 = NTU1 * E1temp
 		E2 = NTU2 * E1temp
 
-		E1r21 = Math.Exp((NTU1 / NTU2) * (NTU1 ^ 0.22) * (Math.Exp(-(NTU2 / NTU1) * NTU1 ^ 0.78) - 1))
-		E2r22 = Math.Exp((NTU2 / NTU1) * (NTU2 ^ 0.22) * (Math.Exp(-(NTU1 / NTU2) * NTU2 ^ 0.78) - 1))
 
 	End Sub
 
@@ -268,7 +264,7 @@ Partial Public Class PlateHeatExchanger
 	End Function
 
 	Public Sub ExtractNumbers(ByVal sNorvotecType As String, ByRef Platavstand As Double, ByRef PlateLangd As Double)
-		Dim sKlistring As String
+		Dim sFirstpart As String
 		Dim sSecondpart As String
 		Dim sChar As Char
 		Dim i As Integer
@@ -278,26 +274,26 @@ Partial Public Class PlateHeatExchanger
 
 		' The parts start as "0" so that a part with no digits still converts to 0. A non-digit
 		' resets the part.
-		sKlistring = 0
+		sFirstpart = 0
 		sSecondpart = 0
 		sThirdpart = 0
 
 		' The type string needs at least 10 characters; indexes 2 to 9 are read. Index 6 counts
 		' toward both the length and the spacing.
 		For i = 2 To 6
-			sChar = System.Convert.ToChar(sNorvotecType.Chars(i))
+			sChar = sNorvotecType.Chars(i)
 			If System.Char.IsNumber(sChar) = True Then
-				sKlistring = sKlistring & sChar.ToString
+				sFirstpart = sFirstpart & sChar.ToString
 				' PlateLangd holds the digits read since the last non-digit. It is left unchanged
 				' if indexes 2 to 6 contain no digit.
-				PlateLangd = System.Convert.ToDouble(sKlistring)
+				PlateLangd = System.Convert.ToDouble(sFirstpart)
 			Else
-				sKlistring = 0
+				sFirstpart = 0
 			End If
 		Next i
 
 		For i = 6 To 7
-			sChar = System.Convert.ToChar(sNorvotecType.Chars(i))
+			sChar = sNorvotecType.Chars(i)
 			If System.Char.IsNumber(sChar) = True Then
 				sSecondpart = sSecondpart & sChar.ToString
 			Else
@@ -306,7 +302,7 @@ Partial Public Class PlateHeatExchanger
 		Next i
 
 		For i = 8 To 9
-			sChar = System.Convert.ToChar(sNorvotecType.Chars(i))
+			sChar = sNorvotecType.Chars(i)
 			If System.Char.IsNumber(sChar) = True Then
 				sThirdpart = sThirdpart & sChar.ToString
 			Else

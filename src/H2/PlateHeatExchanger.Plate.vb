@@ -80,7 +80,7 @@ Partial Public Class PlateHeatExchanger
         Dim UnevenShare, UnevenIncrease, UnevenFactor As Double
         Dim FlowHotIn, TempHotInSaved As Double
         Dim OmegaHotOutFinal, OmegaColdOut As Double
-        Dim KoerTN(150) As String
+        Dim Texts(150) As String
 
         EccMode = False
         FlowType = 5
@@ -135,11 +135,11 @@ Partial Public Class PlateHeatExchanger
         Uneven = CInt(VIN(15))
         '************* VVX name ************
         VVXName = "H" & CStr(Size)
-        FlowHot = CDbl(0.986923267 * FlowHot * 3600 / AirDensity(TotalPressure, 0, TempHotIn))
-        FlowCold = CDbl(0.986923267 * FlowCold * 3600 / AirDensity(TotalPressure, 0, TempColdIn))
+        FlowHot = 0.986923267 * FlowHot * 3600 / AirDensity(TotalPressure, 0, TempHotIn)
+        FlowCold = 0.986923267 * FlowCold * 3600 / AirDensity(TotalPressure, 0, TempColdIn)
         ' From here on, humidity is relative humidity in percent at the inlet temperature.
-        HumidityHot = CDbl(WaterPressure(HumidityHot, TotalPressure) / SaturationPressure(TempHotIn) * 100)
-        HumidityCold = CDbl(WaterPressure(HumidityCold, TotalPressure) / SaturationPressure(TempColdIn) * 100)
+        HumidityHot = WaterPressure(HumidityHot, TotalPressure) / SaturationPressure(TempHotIn) * 100
+        HumidityCold = WaterPressure(HumidityCold, TotalPressure) / SaturationPressure(TempColdIn) * 100
         ' Channel heights, wall and fin widths are converted from mm to m. Example: Wall 0.13
         ' mm becomes 0.00013 m.
         Exhaustchannel = 0.001 * Exhaustchannel
@@ -247,18 +247,18 @@ Partial Public Class PlateHeatExchanger
                 If CorrectionStep = 2 Then
                     HumidityHot = HumidityHotSaved
                 End If
-                VaporPressureHot = CDbl(0.01 * HumidityHot * SaturationPressure(TempHotIn))
-                DewPointHot = CDbl(Tsat(VaporPressureHot))
-                VaporPressureCold = CDbl(0.01 * HumidityCold * SaturationPressure(TempColdIn))
-                OmegaHot = CDbl(Omega(VaporPressureHot, TotalPressure))
-                OmegaCold = CDbl(Omega(VaporPressureCold, TotalPressure))
-                EnthalpyHotIn = CDbl(Entalpi(TempHotIn, OmegaHot))
-                EnthalpyHot = CDbl(Entalpi(TempHotIn, OmegaHot))
-                EnthalpyColdIn = CDbl(Entalpi(TempColdIn, OmegaCold))
+                VaporPressureHot = 0.01 * HumidityHot * SaturationPressure(TempHotIn)
+                DewPointHot = Tsat(VaporPressureHot)
+                VaporPressureCold = 0.01 * HumidityCold * SaturationPressure(TempColdIn)
+                OmegaHot = Omega(VaporPressureHot, TotalPressure)
+                OmegaCold = Omega(VaporPressureCold, TotalPressure)
+                EnthalpyHotIn = Entalpi(TempHotIn, OmegaHot)
+                EnthalpyHot = Entalpi(TempHotIn, OmegaHot)
+                EnthalpyColdIn = Entalpi(TempColdIn, OmegaCold)
                 VelocityHot = FlowHot / (3600 * AreaHot * FreeShareHot)
                 VelocityCold = FlowCold / (3600 * AreaCold * FreeShareHot)
-                DensityHotIn = CDbl(AirDensity(TotalPressure, 0, TempHotIn))
-                DensityColdIn = CDbl(AirDensity(TotalPressure, 0, TempColdIn))
+                DensityHotIn = AirDensity(TotalPressure, 0, TempHotIn)
+                DensityColdIn = AirDensity(TotalPressure, 0, TempColdIn)
                 HeatArea = 2 * Channels * (LengthHot - EdgeHeat) * (LengthCold - EdgeHeat) * 1
                 MassFlowHot = DensityHotIn * VelocityHot * FreeAreaHot
                 MassFlowCold = DensityColdIn * VelocityCold * FreeAreaCold
@@ -294,14 +294,14 @@ Partial Public Class PlateHeatExchanger
                     AirFysData(TempColdMean, SpecHeatCold, ConductivityCold, ViscosityCold)
                     SpeedHot = VelocityHot * (TempHotMean + 273.15) / (TempHotIn + 273.15) * CondFactor
                     SpeedCold = VelocityCold * (TempColdMean + 273.15) / (TempColdIn + 273.15)
-                    DensityHot = CDbl(AirDensity(TotalPressure, 0, TempHotMean))
-                    DensityCold = CDbl(AirDensity(TotalPressure, 0, TempColdMean))
-                    ReHot = CDbl(Reynoldsnumber(SpeedHot, DiameterHot, DensityHot, ViscosityHot))
-                    ReCold = CDbl(Reynoldsnumber(SpeedCold, DiameterHot, DensityCold, ViscosityCold))
-                    PrHot = CDbl(Prandtlnumber(SpecHeatHot, ViscosityHot, ConductivityHot))
-                    PrCold = CDbl(Prandtlnumber(SpecHeatCold, ViscosityCold, ConductivityCold))
-                    HTUBE(ReHot, PrHot, DiameterHot, LengthHot, Roughness, Pitch, Turbulator, KoerTN, NuHot, Exhaustchannel, Size)
-                    HTUBE(ReCold, PrCold, DiameterCold, LengthCold, Roughness, Pitch, Turbulator, KoerTN, NuCold, Exhaustchannel, Size)
+                    DensityHot = AirDensity(TotalPressure, 0, TempHotMean)
+                    DensityCold = AirDensity(TotalPressure, 0, TempColdMean)
+                    ReHot = Reynoldsnumber(SpeedHot, DiameterHot, DensityHot, ViscosityHot)
+                    ReCold = Reynoldsnumber(SpeedCold, DiameterHot, DensityCold, ViscosityCold)
+                    PrHot = Prandtlnumber(SpecHeatHot, ViscosityHot, ConductivityHot)
+                    PrCold = Prandtlnumber(SpecHeatCold, ViscosityCold, ConductivityCold)
+                    HTUBE(ReHot, PrHot, DiameterHot, LengthHot, Roughness, Pitch, Turbulator, Texts, NuHot, Exhaustchannel, Size)
+                    HTUBE(ReCold, PrCold, DiameterCold, LengthCold, Roughness, Pitch, Turbulator, Texts, NuCold, Exhaustchannel, Size)
                     AlfaHot = ConductivityHot * NuHot / DiameterHot
                     AlfaCold = ConductivityCold * NuCold / DiameterCold
                     For Repeat = 1 To 2
@@ -367,7 +367,7 @@ Partial Public Class PlateHeatExchanger
                         CapacityRatio = 1
                     End If
                     Crossflowmultitempeff(Passes, EffPassHot, EffPassCold, TempHotIn, TempColdIn, CapacityRatio, RedFactorUneven, EffectivenessHot, EffectivenessCold, TempHotOut, TempColdOut, TempWall, TempMoister)
-                    SatPressureHotOut = CDbl(SaturationPressure(TempHotOut))
+                    SatPressureHotOut = SaturationPressure(TempHotOut)
                     ' The outlet vapour pressure is capped at saturation at the outlet
                     ' temperature. Moisture above that cap counts as condensate.
                     If SatPressureHotOut < VaporPressureHot Then
@@ -375,11 +375,11 @@ Partial Public Class PlateHeatExchanger
                     Else
                         VaporPressureHotOut = VaporPressureHot
                     End If
-                    OmegaHotOut = CDbl(Omega(VaporPressureHotOut, TotalPressure))
-                    EnthalpyHotOut = CDbl(Entalpi(TempHotOut, OmegaHotOut))
+                    OmegaHotOut = Omega(VaporPressureHotOut, TotalPressure)
+                    EnthalpyHotOut = Entalpi(TempHotOut, OmegaHotOut)
                     ' The cold outlet enthalpy uses the mean of the last two outlet
                     ' temperatures.
-                    EnthalpyColdOut = CDbl(Entalpi(0.5 * (TempColdOutOld + TempColdOut), OmegaCold))
+                    EnthalpyColdOut = Entalpi(0.5 * (TempColdOutOld + TempColdOut), OmegaCold)
                     DeltaEnthalpyHot = EnthalpyHot - EnthalpyHotOut
                     DeltaEnthalpyCold = EnthalpyColdOut - EnthalpyColdIn
                     PowerCold = MassFlowCold * DeltaEnthalpyCold
@@ -403,9 +403,9 @@ Partial Public Class PlateHeatExchanger
                     If CorrectionStep = 1 Then
                         EffectivenessColdDry = EffectivenessCold
                         OmegaHotDry = OmegaHot
-                        VaporPressureHotDry = CDbl(HumidityHot * SaturationPressure(TempHotIn) / 100)
+                        VaporPressureHotDry = HumidityHot * SaturationPressure(TempHotIn) / 100
                         OmegaSat = VaporPressureHotDry / (TotalPressure - VaporPressureHotDry) * 0.622
-                        SatPressureCold = CDbl(SaturationPressure(TempColdIn))
+                        SatPressureCold = SaturationPressure(TempColdIn)
                         OmegaSatCold = SatPressureCold / (TotalPressure - SatPressureCold) * 0.622
                         OmegaDiff = OmegaSat - OmegaSatCold
                         FactorA = 13.06 - 1944.7 * OmegaDiff + 83716 * OmegaDiff ^ 2
@@ -428,11 +428,11 @@ Partial Public Class PlateHeatExchanger
                         EffectivenessCold = EffectivenessColdNew
                         TempColdOut = EffectivenessColdNew * (TempHotIn - TempColdIn) + TempColdIn
                         PowerCold = MassFlowCold * SpecHeatCold * (TempColdOut - TempColdIn) / 1000
-                        DewPoint = CDbl(Tsat(VaporPressureHotDry))
-                        OmegaSat = CDbl(SaturationPressure(DewPoint) / (TotalPressure - SaturationPressure(DewPoint)) * 0.622)
+                        DewPoint = Tsat(VaporPressureHotDry)
+                        OmegaSat = SaturationPressure(DewPoint) / (TotalPressure - SaturationPressure(DewPoint)) * 0.622
                         PowerDry = MassFlowHot * SpecHeatHot * (TempHotIn - DewPoint) / 1000
                         PowerLatent = PowerCold - PowerDry
-                        EnthalpyHotOutNew = CDbl(Entalpi(DewPoint, OmegaSat) - PowerLatent / MassFlowHot)
+                        EnthalpyHotOutNew = Entalpi(DewPoint, OmegaSat) - PowerLatent / MassFlowHot
                         CoefA = -5.7396715
                         CoefB = 0.63816295
                         CoefC = -0.0040155004
@@ -455,10 +455,10 @@ Partial Public Class PlateHeatExchanger
                         OmegaHotOut = (EnthalpyHotOutNew - 1.005 * TempHotOut) / (2500 + 1.86 * TempHotOut)
                         Condensate = MassFlowHot * 3600 * (OmegaHotDry - OmegaHotOut)
                         HumidityHot = HumidityHotSaved
-                        VaporPressureHot = CDbl(0.01 * HumidityHotSaved * SaturationPressure(TempHotIn))
-                        DewPointHot = CDbl(Tsat(VaporPressureHot))
-                        OmegaHot = CDbl(Omega(VaporPressureHot, TotalPressure))
-                        EnthalpyHot = CDbl(Entalpi(TempHotIn, OmegaHot))
+                        VaporPressureHot = 0.01 * HumidityHotSaved * SaturationPressure(TempHotIn)
+                        DewPointHot = Tsat(VaporPressureHot)
+                        OmegaHot = Omega(VaporPressureHot, TotalPressure)
+                        EnthalpyHot = Entalpi(TempHotIn, OmegaHot)
                     End If
                 End If
 
@@ -470,7 +470,7 @@ Partial Public Class PlateHeatExchanger
                     If CorrectionStep = 1 Then
                         EffectivenessColdDry = EffectivenessCold
                         OmegaHotDry = OmegaHot
-                        VaporPressureHotDry = CDbl(HumidityHot * SaturationPressure(TempHotIn) / 100)
+                        VaporPressureHotDry = HumidityHot * SaturationPressure(TempHotIn) / 100
                         OmegaSat = VaporPressureHotDry / (TotalPressure - VaporPressureHotDry) * 0.622
                         Continue Do
                     ElseIf CorrectionStep = 2 Then
@@ -509,11 +509,11 @@ Partial Public Class PlateHeatExchanger
                         EffectivenessCold = EffectivenessColdNew
                         TempColdOut = EffectivenessColdNew * (TempHotIn - TempColdIn) + TempColdIn
                         PowerCold = MassFlowCold * SpecHeatCold * (TempColdOut - TempColdIn) / 1000
-                        DewPoint = CDbl(Tsat(VaporPressureHotDry))
-                        OmegaSat = CDbl(SaturationPressure(DewPoint) / (TotalPressure - SaturationPressure(DewPoint)) * 0.622)
+                        DewPoint = Tsat(VaporPressureHotDry)
+                        OmegaSat = SaturationPressure(DewPoint) / (TotalPressure - SaturationPressure(DewPoint)) * 0.622
                         PowerDry = MassFlowHot * SpecHeatHot * (TempHotIn - DewPoint) / 1000
                         PowerLatent = PowerCold - PowerDry
-                        EnthalpyHotOutNew = CDbl(Entalpi(DewPoint, OmegaSat) - PowerLatent / MassFlowHot)
+                        EnthalpyHotOutNew = Entalpi(DewPoint, OmegaSat) - PowerLatent / MassFlowHot
                         CoefA = -5.7396715
                         CoefB = 0.63816295
                         CoefC = -0.0040155004
@@ -532,10 +532,10 @@ Partial Public Class PlateHeatExchanger
                         OmegaHotOut = (EnthalpyHotOutNew - 1.005 * TempHotOut) / (2500 + 1.86 * TempHotOut)
                         Condensate = MassFlowHot * 3600 * (OmegaHotDry - OmegaHotOut)
                         HumidityHot = HumidityHotSaved
-                        VaporPressureHot = CDbl(0.01 * HumidityHotSaved * SaturationPressure(TempHotIn))
-                        DewPointHot = CDbl(Tsat(VaporPressureHot))
-                        OmegaHot = CDbl(Omega(VaporPressureHot, TotalPressure))
-                        EnthalpyHot = CDbl(Entalpi(TempHotIn, OmegaHot))
+                        VaporPressureHot = 0.01 * HumidityHotSaved * SaturationPressure(TempHotIn)
+                        DewPointHot = Tsat(VaporPressureHot)
+                        OmegaHot = Omega(VaporPressureHot, TotalPressure)
+                        EnthalpyHot = Entalpi(TempHotIn, OmegaHot)
                     End If
                 End If
                 Exit Do
@@ -546,20 +546,20 @@ Partial Public Class PlateHeatExchanger
             If CorrectionStep <> 2 Then
                 TempColdOut = 0.5 * (TempColdOutOld + TempColdOut)
             End If
-            SatPressureHotOut = CDbl(SaturationPressure(TempHotOut))
+            SatPressureHotOut = SaturationPressure(TempHotOut)
             If SatPressureHotOut < VaporPressureHot Then
                 VaporPressureHotOut = SatPressureHotOut
             Else
                 VaporPressureHotOut = VaporPressureHot
             End If
-            OmegaHotOut = CDbl(Omega(VaporPressureHotOut, TotalPressure))
-            EnthalpyColdOut = CDbl(Entalpi(TempColdOut, OmegaCold))
+            OmegaHotOut = Omega(VaporPressureHotOut, TotalPressure)
+            EnthalpyColdOut = Entalpi(TempColdOut, OmegaCold)
             DeltaEnthalpyCold = EnthalpyColdOut - EnthalpyColdIn
             PowerCold = MassFlowCold * DeltaEnthalpyCold
             Condensate = MassFlowHot * 3600 * (OmegaHot - OmegaHotOut)
             SpeedHot = SpeedHot / CondFactor
-            Pdrop(Passes, ReHot, DensityHot, SpeedHot, DiameterHot, ViscosityHot, Exhaustchannel, ChannelCold, Wall, LengthHot, Beta, Pitch, Roughness, Turbulator, KoerTN, StagType, PressureDropHot)
-            Pdrop(Passes, ReCold, DensityCold, SpeedCold, DiameterCold, ViscosityCold, ChannelCold, ChannelCold, Wall, LengthCold, Beta, Pitch, Roughness, Turbulator, KoerTN, StagType, PressureDropCold)
+            Pdrop(Passes, ReHot, DensityHot, SpeedHot, DiameterHot, ViscosityHot, Exhaustchannel, ChannelCold, Wall, LengthHot, Beta, Pitch, Roughness, Turbulator, Texts, StagType, PressureDropHot)
+            Pdrop(Passes, ReCold, DensityCold, SpeedCold, DiameterCold, ViscosityCold, ChannelCold, ChannelCold, Wall, LengthCold, Beta, Pitch, Roughness, Turbulator, Texts, StagType, PressureDropCold)
             If Size = 850 And Exhaustchannel = 0.002 AndAlso ((PressureDropHot > 80 Or PressureDropCold > 80) And (PressureDropHot < 210 Or PressureDropCold < 210)) Then
                 PressureDropHot = PressureDropHot + 2
                 PressureDropCold = PressureDropCold + 2
@@ -645,13 +645,13 @@ Partial Public Class PlateHeatExchanger
         ' by the same fraction.
         If VIN(14) = 1 Then
             If VIN(2) < VIN(6) Then
-                PressureDropHot = CDbl((1 + Diffpressure(Math.Abs(VIN(6) - VIN(2)), Exhaustchannel * 1000)) * PressureDropHot)
-                PressureDropCold = CDbl((1 - Diffpressure(Math.Abs(VIN(6) - VIN(2)), Exhaustchannel * 1000)) * PressureDropCold)
+                PressureDropHot = (1 + Diffpressure(Math.Abs(VIN(6) - VIN(2)), Exhaustchannel * 1000)) * PressureDropHot
+                PressureDropCold = (1 - Diffpressure(Math.Abs(VIN(6) - VIN(2)), Exhaustchannel * 1000)) * PressureDropCold
                 PressureDropHotStd = PressureDropHot * (DensityHot / 1.2)
                 PressureDropColdStd = PressureDropCold * (DensityCold / 1.2)
             Else
-                PressureDropHot = CDbl((1 - Diffpressure(Math.Abs(VIN(2) - VIN(6)), Exhaustchannel * 1000)) * PressureDropHot)
-                PressureDropCold = CDbl((1 + Diffpressure(Math.Abs(VIN(2) - VIN(6)), Exhaustchannel * 1000)) * PressureDropCold)
+                PressureDropHot = (1 - Diffpressure(Math.Abs(VIN(2) - VIN(6)), Exhaustchannel * 1000)) * PressureDropHot
+                PressureDropCold = (1 + Diffpressure(Math.Abs(VIN(2) - VIN(6)), Exhaustchannel * 1000)) * PressureDropCold
                 PressureDropHotStd = PressureDropHot * (DensityHot / 1.2)
                 PressureDropColdStd = PressureDropCold * (DensityCold / 1.2)
             End If
@@ -663,10 +663,10 @@ Partial Public Class PlateHeatExchanger
             FlowHotIn = FlowHot
             TempHotInSaved = TempHotIn
             ' Flows are converted back from m³/h using the inlet densities.
-            FlowHot = CDbl(1.0132499997084372 * (FlowHot / 3600) * AirDensity(TotalPressure, 0, TempHotIn))
-            FlowCold = CDbl(1.0132499997084372 * (FlowCold / 3600) * AirDensity(TotalPressure, 0, TempColdIn))
-            OmegaHotOutFinal = CDbl(Omega(VaporPressureHotOut / SaturationPressure(TempHotOut) * SaturationPressure(TempHotOut), TotalPressure))
-            OmegaColdOut = CDbl(Omega(VaporPressureCold / SaturationPressure(TempColdOut) * SaturationPressure(TempColdOut), TotalPressure))
+            FlowHot = 1.0132499997084372 * (FlowHot / 3600) * AirDensity(TotalPressure, 0, TempHotIn)
+            FlowCold = 1.0132499997084372 * (FlowCold / 3600) * AirDensity(TotalPressure, 0, TempColdIn)
+            OmegaHotOutFinal = Omega(VaporPressureHotOut / SaturationPressure(TempHotOut) * SaturationPressure(TempHotOut), TotalPressure)
+            OmegaColdOut = Omega(VaporPressureCold / SaturationPressure(TempColdOut) * SaturationPressure(TempColdOut), TotalPressure)
             For i = 1 To 19
                 VOUT(i) = VIN(i)
             Next
@@ -692,7 +692,7 @@ Partial Public Class PlateHeatExchanger
             VOUT(41) = EffectivenessHot
             VOUT(42) = EffectivenessCold
             If FormatNumber(VOUT(21), 3) = FormatNumber(VOUT(25), 3) Then
-                VOUT(45) = CDbl(EffectivenessClass(FlowHotIn, TempHotInSaved, EffectivenessHot, PressureDropCold, PressureDropHot, PowerCold, VIN(13)))
+                VOUT(45) = EffectivenessClass(FlowHotIn, TempHotInSaved, EffectivenessHot, PressureDropCold, PressureDropHot, PowerCold, VIN(13))
             End If
         End If
 
