@@ -81,14 +81,11 @@ namespace NorvotecWrapperConsole
             Parameters[15] = request.FlowShape;
             // Size and channel are passed as separate arguments instead of going into the
             // parameter array.
-            double HEXSize = request.SizeHEX;
-            double HEXChannel = request.ChannelHEX;
-
-            h2.CrossH2(ref Parameters, HEXSize, HEXChannel, ref Results); // H2 heat exchanger
+            h2.CrossH2(ref Parameters, request.SizeHEX, request.ChannelHEX, ref Results); // H2 heat exchanger
             request.WarmOutletFlow = Math.Round(Results[21], 1);
             // The pressure pair combines slot 22 with slot 43, and the cold pair uses slots 26 and
             // 44, both rounded to whole numbers.
-            request.WarmPressureOut = Convert.ToString(Math.Round(Results[22]) + "/" + Math.Round(Results[43]));
+            request.WarmPressureOut = Math.Round(Results[22]) + "/" + Math.Round(Results[43]);
             request.WarmOutletTemp = Math.Round(Results[23], 2);
             request.WarmMoistOut = Math.Round(Results[24], 1);
             // The library's fractions become percentages, for example 0.8234 gives 82.34.

@@ -194,7 +194,7 @@ Public Class RotorUnit
 
         Dim strRotorType, strRotorEdge, strDepthEdge, strStyleEdge, strHorEdge As String
         Dim strCasingType, strDucting, strPurgeSector As String
-        Dim intCasingHeight, intCasingLenght As Integer
+        Dim intCasingHeight, intCasingLength As Integer
 
         Dim strRotorDia As String
         Dim intRotorDia As Integer
@@ -244,16 +244,15 @@ Public Class RotorUnit
 
         'Set Rotor properites:
         Dim intNRPM As Integer
-        Dim strREF As String = strRotorType
-        intNRPM = clsRotor.GetNominalRPM(strREF)
+        intNRPM = clsRotor.GetNominalRPM(strRotorType)
         Dim dblWellheight As Double = GetRotorWellHeight(strRotorEdge)
         Dim intRotorDepth As Integer = GetRotorDepth(strDepthEdge)
         Dim styleRotorStyle As Rotor.RotorStyle = GetRotorStyle(strStyleEdge)
-        Dim styleRotorFoil As Rotor.RotorFoil = clsRotor.GetRotorFoil(strREF)
+        Dim styleRotorFoil As Rotor.RotorFoil = clsRotor.GetRotorFoil(strRotorType)
         Dim blnRotorHorizontal As Boolean = GetRotorHorizontal(strHorEdge)
         Dim styleRotorPurgeSector As ePurgeAngle = GetRotorPurgeSector(strPurgeSector)
         Dim rotorThisRotor As New Rotor
-        rotorThisRotor.setRotorDataLeak(strREF, intNRPM, intRotorDia, dblWellheight, intRotorDepth, styleRotorPurgeSector, 0, strCasingType, styleRotorStyle, styleRotorFoil, blnRotorHorizontal)
+        rotorThisRotor.setRotorDataLeak(strRotorType, intNRPM, intRotorDia, dblWellheight, intRotorDepth, styleRotorPurgeSector, 0, strCasingType, styleRotorStyle, styleRotorFoil, blnRotorHorizontal)
 
         'Set drive-unit
         Dim driveMotorDrive As Driveunit.Drives
@@ -272,13 +271,13 @@ Public Class RotorUnit
         Dim intCasingDepth As Integer
         ' Without a casing, height, length and depth keep their default of 0.
         If GetCasingType(strCasingType, rotorThisRotor.Diameter) <> eCasingType.NoCasing Then
-            Call clsCasing.SmallestPossibleCasing(rotorThisRotor.Diameter, strCasingType, rotorThisRotor.DepthType, driveThisDriveUnit, intCasingHeight, intCasingLenght, intCasingDepth)
+            Call clsCasing.SmallestPossibleCasing(rotorThisRotor.Diameter, strCasingType, rotorThisRotor.DepthType, driveThisDriveUnit, intCasingHeight, intCasingLength, intCasingDepth)
 
             'Override type key dimensions
             If KeyLine2Text <> "" Then
                 ' The W value overrides the computed casing length: characters 1-4 of
                 ' "W1200,H1500" give 1200.
-                If Not Int32.TryParse(KeyLine2Text.Substring(1, 4), intCasingLenght) Then
+                If Not Int32.TryParse(KeyLine2Text.Substring(1, 4), intCasingLength) Then
                     Throw New ArgumentException("Invalid casing width " & KeyLine2Text)
                 End If
 
@@ -292,7 +291,7 @@ Public Class RotorUnit
         Dim csThisCasing As New Casing
         csThisCasing.CasingType = strCasingType
         csThisCasing.Height = intCasingHeight
-        csThisCasing.Length = intCasingLenght
+        csThisCasing.Length = intCasingLength
         csThisCasing.Depth = intCasingDepth
         csThisCasing.Insulated = Casing.Insulation.i0
         csThisCasing.ConnectionPlates = Casing.eDuctconnections.dcNone
