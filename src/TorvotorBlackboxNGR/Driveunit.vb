@@ -32,10 +32,6 @@ Public Class Driveunit
         Dim DriveKey As String
     End Structure
 
-    ''' <summary>
-    ''' driveNone must stay 0, because getPrice and getBNPPrice test the drive type against the
-    ''' literal 0.
-    ''' </summary>
     Public Enum Drives
         driveNone = 0
         driveConstT = 1
@@ -1044,8 +1040,7 @@ Public Class Driveunit
     ''' lookup.
     ''' </summary>
     Public Function getPrice(FileName As String) As Double
-        ' Compares against 0, which works only because driveNone is declared as 0.
-        If udtDrivetype = 0 Then
+        If udtDrivetype = Drives.driveNone Then
             Return 0
         End If
         Dim sPrisnamn As String = Me.getDriveunit.PriceName
@@ -1064,7 +1059,7 @@ Public Class Driveunit
     ''' does not depend on rotor type, voltage or the selected drive model.
     ''' </summary>
     Public Function getBNPPrice(FileName As String) As Double
-        If udtDrivetype = 0 Then
+        If udtDrivetype = Drives.driveNone Then
             Return 0
         ElseIf pCurrentList.FileName <> FileName Then
             If Not pCurrentList.openFile(FileName, True) Then Return 999999
