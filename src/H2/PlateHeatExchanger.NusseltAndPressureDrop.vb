@@ -159,7 +159,7 @@ Partial Public Class PlateHeatExchanger
 
         ' Re is recomputed here, so the value passed in is ignored.
         Re = density * velocity * Diameter / viscosity
-        Dim mypdrop As Double
+        Dim EntranceLoss As Double
         Dim Contpdrop As Double
         Dim f As Double
         Dim turbmult As Double
@@ -170,14 +170,14 @@ Partial Public Class PlateHeatExchanger
 
         ' At exactly 2100 the entrance loss is laminar but f is turbulent.
         If Re <= 2100 Then
-            mypdrop = 0.75
-            mypdrop = mypdrop + 0.25
+            EntranceLoss = 0.75
+            EntranceLoss = EntranceLoss + 0.25
         Else
             'Basic modell
-            mypdrop = 0.496786 - 0.266609 * Porosity - 0.222676 * Porosity ^ 2 'R2=0.927
+            EntranceLoss = 0.496786 - 0.266609 * Porosity - 0.222676 * Porosity ^ 2 'R2=0.927
         End If
 
-        mypdrop = (1 - Porosity) ^ 2 + mypdrop
+        EntranceLoss = (1 - Porosity) ^ 2 + EntranceLoss
         'dry fric modell
         f = 24 / Re
         ' turbulent modell
@@ -225,7 +225,7 @@ Partial Public Class PlateHeatExchanger
         ' Delning must be nonzero here.
         If Stagtyp > 1.5 Then f = f * (1 + (Diameter / Delning) ^ 0.7)
 
-        Contpdrop = (f * l * 4 / Diameter + mypdrop)
+        Contpdrop = (f * l * 4 / Diameter + EntranceLoss)
         ' Density 1.2, velocity 2, loss 5 and one pass give 12.
         Pdrop = (Passes * Contpdrop * density * velocity ^ 2) / 2
 
@@ -233,10 +233,10 @@ Partial Public Class PlateHeatExchanger
 
     Public Sub PdropBypass(ByVal Volumeflowrate As Object, ByVal Pressuredrop As Object,
                    ByVal density As Object, ByVal Height As Object,
-                   ByRef Witdh As Object, ByRef BPSCode As Object)
+                   ByRef Width As Object, ByRef BPSCode As Object)
         Dim bypasscoeff As Double
-        Dim answer0 As Double
-        Dim answer As Double
+        Dim BypassVelocity As Double
+        Dim BypassArea As Double
 
         If density < 0.1 Then density = 1.2
 
@@ -278,20 +278,20 @@ Partial Public Class PlateHeatExchanger
             End Select
         End If
 
-        answer0 = Sqrt(2 * Pressuredrop / (density * bypasscoeff))
-        answer = Volumeflowrate / answer0
+        BypassVelocity = Sqrt(2 * Pressuredrop / (density * bypasscoeff))
+        BypassArea = Volumeflowrate / BypassVelocity
 
         If BPSCode >= 1001 Then
-            Witdh = (answer / Height) + 0.04
+            Width = (BypassArea / Height) + 0.04
         Else
-            Witdh = answer / Height
+            Width = BypassArea / Height
         End If
 
 
-        Witdh = Witdh * 1000
+        Width = Width * 1000
         ' Int truncates first: 124.9 gives 120, while 125.0 gives 130.
-        Witdh = 10 * Int(Int(Witdh) / 10 + 0.5)
-        Witdh = System.Math.Round(Witdh, 0)
+        Width = 10 * Int(Int(Width) / 10 + 0.5)
+        Width = System.Math.Round(Width, 0)
 
     End Sub
 
